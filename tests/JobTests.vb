@@ -11,8 +11,9 @@ Public Class JobTests
     ' runs it with args and returns the folder.
     Private Shared Function Run(ByVal list As String, ByVal oldList As String, ByVal ParamArray args() As String) As String
         Dim dir As String = Directory.CreateTempSubdirectory("colorblender").FullName
+        ' .clr files left in the build folder by a run started from the README stay behind.
         For Each f As String In Directory.GetFiles(BuildDir)
-            File.Copy(f, Path.Combine(dir, Path.GetFileName(f)))
+            If Not f.EndsWith(".clr") Then File.Copy(f, Path.Combine(dir, Path.GetFileName(f)))
         Next
         If list IsNot Nothing Then File.WriteAllText(Path.Combine(dir, "colorslist_i.clr"), list.Replace("|", vbLf))
         If oldList IsNot Nothing Then File.WriteAllText(Path.Combine(dir, "colorslist.clr"), oldList)
