@@ -11,7 +11,7 @@ Public Class Form1
     ''' </summary>
     Dim Args() As String = Environment.GetCommandLineArgs ' Get command line args
     Dim _Color As Color = Nothing ' Has the color
-    Dim DoNotUseLrp As Boolean = False
+    Dim DoNotUseLerp As Boolean = False
     Dim ColorsList As New Generic.List(Of Color) ' List of loaded colors
     Dim FixedColorsList As New Generic.List(Of String) ' List of lerp colors
 
@@ -26,14 +26,14 @@ Public Class Form1
             If Args.Length >= 3 AndAlso Args(1).ToLower = "readlist" Then
                 ' The text converts implicitly to Boolean, so "True", "False" or a number work;
                 ' any other text throws and ends in ERROR.clr.
-                DoNotUseLrp = Args(2)
+                DoNotUseLerp = Args(2)
             End If
 
             ' First check if list is passed
             Try
                 ' Exit Sub is part of the single-line If, so it runs only for "readlist". With no
                 ' arguments the index error is swallowed here and raised again further down.
-                If Args(1).ToLower = "readlist" Then ReadColorsFromList(DoNotUseLrp) : Exit Sub
+                If Args(1).ToLower = "readlist" Then ReadColorsFromList(DoNotUseLerp) : Exit Sub
             Catch ex As Exception
             End Try
 
