@@ -62,7 +62,7 @@ Public Class Form1
 
             ' Save the resulting color - for returning back to cmd
             Dim wText As New IO.StreamWriter(System.AppDomain.CurrentDomain.BaseDirectory & "color.clr", False)
-            wText.Write(ColorTranslator.ToHtml(_Color).ToString)
+            wText.Write(ColorTranslator.ToHtml(_Color))
             wText.Close()
 
             ' Close window
@@ -71,7 +71,7 @@ Public Class Form1
         Catch ex As Exception
             ' Writes to file on error
             Dim wText As New IO.StreamWriter(System.AppDomain.CurrentDomain.BaseDirectory & "ERROR.clr", False)
-            wText.Write(ex.Message.ToString)
+            wText.Write(ex.Message)
             wText.Close()
             Me.Close()
         End Try
@@ -103,7 +103,7 @@ Public Class Form1
                     ' Read line and add color
                     Dim line As String = reader.ReadLine
 
-                    ColorsList.Add(System.Drawing.ColorTranslator.FromHtml(line.ToUpper.ToString))
+                    ColorsList.Add(System.Drawing.ColorTranslator.FromHtml(line.ToUpper))
                 Catch ex As Exception
                     reader.Close()
                     Dim wErrText As New IO.StreamWriter(System.AppDomain.CurrentDomain.BaseDirectory & "ERROR.clr", False)
@@ -116,7 +116,7 @@ Public Class Form1
             reader.Close()
 
             ' Begin lerping colors
-            For i = 0 To ColorsList.Count - 1 Step +2
+            For i = 0 To ColorsList.Count - 1 Step 2
 
                 Dim FirstColor As Color = Nothing
                 Dim SecondColor As Color = Nothing
@@ -166,7 +166,7 @@ Public Class Form1
         Catch ex As Exception
             ' Writes to file on error
             Dim wText As New IO.StreamWriter(System.AppDomain.CurrentDomain.BaseDirectory & "ERROR.clr", False)
-            wText.Write(ex.Message.ToString)
+            wText.Write(ex.Message)
             wText.Close()
             Me.Close()
         End Try
